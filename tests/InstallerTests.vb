@@ -70,7 +70,7 @@ Public Class InstallerTests
 
     Private ReadOnly Property Installed As String
         Get
-            Return String.Join("|", Directory.GetDirectories(Uninstall).Select(AddressOf Path.GetFileName))
+            Return String.Join("|", Directory.GetDirectories(Uninstall).Select(AddressOf Path.GetFileName).OrderBy(Function(name) name))
         End Get
     End Property
 
@@ -91,5 +91,42 @@ Public Class InstallerTests
             Assert.Equal(command, ClassesRootValue("" & name & "/shell/open/command"))
             Assert.Equal("""" & Path.Combine(Bin, "easytranscript.ico") & """", ClassesRootValue("" & name & "/DefaultIcon"))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub NothingInstalledDownloadsAndInstallsVlcThenJava()
+        Run(True, "prerequisites:Return", "VLC Setup:Return", "Java Setup:Return", "Success:Return")
+        Assert.Matches("(?s)GET http://www.vendor.example/easydownloads/installer/VLC64.exe .*GET http://www.vendor.example/easydownloads/installer/Java64.exe ", Output.ToString())
+        Assert.Equal("java 8 update 431|vlc media player", Installed)
+    End Sub
+
+    <Fact>
+    Public Sub Java5IsUpdatedAlone()
+        AddUninstallEntry("VLC media player", "3.0.20")
+        AddUninstallEntry("Java 5 Update 22", "5.0.220")
+        Run(True, "prerequisites:Return", "Java Setup:Return", "Success:Return")
+        Assert.Matches("^GET http://www.vendor.example/easydownloads/installer/Java64.exe HTTP/1.[01]$", Output.ToString().Trim())
+    End Sub
+
+    <Fact>
+    Public Sub CurrentVlcAndJavaNeedNoDownload()
+        AddUninstallEntry("VLC media player", "3.0.20")
+        AddUninstallEntry("Java 8 Update 401", "8.0.4010.10")
+        Run(True, "prerequisites:Return", "Success:Return")
+        Assert.Equal("", Output.ToString().Trim())
+    End Sub
+
+    <Fact>
+    Public Sub CancelledInstallerEndsInError()
+        Run(True, "prerequisites:Return", "VLC Setup:Escape", "Error:Return")
+        Assert.DoesNotContain("Java64", Output.ToString())
+        Assert.Equal("", Installed)
+    End Sub
+
+    <Fact>
+    Public Sub UnreadableJavaVersionWarnsAndGoesOn()
+        AddUninstallEntry("VLC media player", "3.0.20")
+        AddUninstallEntry("Java(TM) 6")
+        Run(True, "Warning:Return", "prerequisites:Return", "Success:Return")
     End Sub
 End Class
