@@ -61,12 +61,21 @@ Public Class Form1
     End Sub
 
     Private Sub web_DownloadFileCompleted(ByVal sender As Object, ByVal e As ComponentModel.AsyncCompletedEventArgs) Handles helper.DownloadFileCompleted
-        ProgressBar1.Style = ProgressBarStyle.Marquee
-        Label1.Hide()
-        ListBox1.Items.Add("Download successful. Please follow the steps described in the installer...")
-        Dim startInfo = New ProcessStartInfo(workingstring)
-        p = Process.Start(startInfo)
-        waiter.RunWorkerAsync()
+        Try
+            If e.Error IsNot Nothing Then Throw e.Error
+            ProgressBar1.Style = ProgressBarStyle.Marquee
+            Label1.Hide()
+            ListBox1.Items.Add("Download successful. Please follow the steps described in the installer...")
+            Dim startInfo = New ProcessStartInfo(workingstring)
+            p = Process.Start(startInfo)
+            waiter.RunWorkerAsync()
+        Catch ex As Exception
+            ProgressBar1.Hide()
+            Label1.Hide()
+
+            MessageBox.Show(My.Resources.error_no_connection & vbNewLine & IIf(IsInstalled("VLC"), String.Empty, "- VLC") & vbNewLine & IIf(IsInstalled("Java"), String.Empty, "- Java"), "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End
+        End Try
     End Sub
 
     Private Function IsInstalled(ByVal ProgramName As String) As Boolean

@@ -129,4 +129,10 @@ Public Class InstallerTests
         AddUninstallEntry("Java(TM) 6")
         Run(True, "Warning:Return", "prerequisites:Return", "Success:Return")
     End Sub
+
+    <Fact>
+    Public Sub FailedDownloadEndsInNoConnectionError()
+        Run(False, "prerequisites:Return", "Error:Return")
+        Assert.Equal("", Installed)
+    End Sub
 End Class
