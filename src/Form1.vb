@@ -26,14 +26,14 @@ Public Class Form1
                 If Not IsInstalled("VLC") Then
                     ListBox1.Items.Add("VLC is required. Downloading...")
 
-                    helper.DownloadFileAsync(New Uri("http://www.vendor.example/easydownloads/installer/VLC" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "VLCInstaller.exe"))
+                    helper.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/VLC" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "VLCInstaller.exe"))
                     workingstring = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "VLCInstaller.exe")
                     workingon = "VLC"
                 ElseIf Not IsInstalled("Java") Or javaneedsanupdate Then
                     javaneedsanupdate = False
                     ListBox1.Items.Add("Java is required. Downloading...")
 
-                    helper.DownloadFileAsync(New Uri("http://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
+                    helper.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
                     workingstring = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe")
                     workingon = "Java"
                 Else
@@ -128,7 +128,7 @@ Public Class Form1
 
                 workingstring = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe")
                 workingon = "Java"
-                helper.DownloadFileAsync(New Uri("http://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
+                helper.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
                 Return
             End If
 

@@ -1,5 +1,6 @@
-' Runs the built program under Mono as a user does: its own registry folder and working folder, the download
-' server stand-in when asked for, and each dialog answered in turn by its title (xdotool, on the Xvfb display).
+' Runs the built program under Mono as a user does: its own registry folder (also its XDG_CONFIG_HOME, where the
+' stand-in's certificate is trusted) and working folder, the download server stand-in when asked for, and each
+' dialog answered in turn by its title (xdotool, on the Xvfb display).
 Public Class InstallerTests
     Implements IDisposable
 
@@ -34,6 +35,7 @@ Public Class InstallerTests
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(Bin, exe) & """ " & arguments) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = Work}
         info.EnvironmentVariables("MONO_REGISTRY_PATH") = Registry
+        info.EnvironmentVariables("XDG_CONFIG_HOME") = Registry
         info.EnvironmentVariables("http_proxy") = "http://127.0.0.1:" & Port
         Start = Process.Start(info)
         AddHandler Start.OutputDataReceived, Sub(sender, e)
@@ -96,7 +98,7 @@ Public Class InstallerTests
     <Fact>
     Public Sub NothingInstalledDownloadsAndInstallsVlcThenJava()
         Run(True, "prerequisites:Return", "VLC Setup:Return", "Java Setup:Return", "Success:Return")
-        Assert.Matches("(?s)GET http://www.vendor.example/easydownloads/installer/VLC64.exe .*GET http://www.vendor.example/easydownloads/installer/Java64.exe ", Output.ToString())
+        Assert.Matches("(?s)CONNECT www.vendor.example:443 .*GET /easydownloads/installer/VLC64.exe .*CONNECT www.vendor.example:443 .*GET /easydownloads/installer/Java64.exe ", Output.ToString())
         Assert.Equal("java 8 update 431|vlc media player", Installed)
     End Sub
 
@@ -105,7 +107,7 @@ Public Class InstallerTests
         AddUninstallEntry("VLC media player", "3.0.20")
         AddUninstallEntry("Java 5 Update 22", "5.0.220")
         Run(True, "prerequisites:Return", "Java Setup:Return", "Success:Return")
-        Assert.Matches("^GET http://www.vendor.example/easydownloads/installer/Java64.exe HTTP/1.[01]$", Output.ToString().Trim())
+        Assert.Matches("^CONNECT www.vendor.example:443 HTTP/1.[01]\s+GET /easydownloads/installer/Java64.exe HTTP/1.[01]$", Output.ToString().Trim())
     End Sub
 
     <Fact>
