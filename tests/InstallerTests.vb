@@ -86,7 +86,7 @@ Public Class InstallerTests
     <Fact>
     Public Sub AnsweringNoRegistersTheFileTypesAndEnds()
         Run(False, "prerequisites:Escape", "Success:Return")
-        Dim command = """" & Path.Combine(Bin, "easytranscript.exe") & """ %1"
+        Dim command = """" & Path.Combine(Bin, "easytranscript.exe") & """ ""%1"""
         For Each type In {".etp=easytranscript Transkript", ".etm=easytranscript Projekt"}
             Dim extension = type.Split("="c)(0), name = type.Split("="c)(1)
             Assert.Equal(name, ClassesRootValue("" & extension))
