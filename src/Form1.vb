@@ -95,7 +95,7 @@ Public Class Form1
                 value = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\" & keyName).GetValue("DisplayName")
                 If value IsNot Nothing AndAlso value.ToString.ToLower.Contains("java") Then
                     value = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\" & keyName).GetValue("DisplayVersion")
-                    If value.ToString.StartsWith("5") Then Return True
+                    If value IsNot Nothing AndAlso value.ToString.StartsWith("5") Then Return True
                 End If
             Next
             Return False

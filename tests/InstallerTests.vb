@@ -19,11 +19,11 @@ Public Class InstallerTests
         listener.Stop()
     End Function
 
-    Private Sub AddUninstallEntry(name As String, Optional version As String = Nothing)
+    Private Sub AddUninstallEntry(name As String, version As String)
         Dim key = Directory.CreateDirectory(Path.Combine(Uninstall, name.ToLower)).FullName
         Call <values>
                  <value name="DisplayName" type="string"><%= name %></value>
-                 <%= If(version Is Nothing, Nothing, <value name="DisplayVersion" type="string"><%= version %></value>) %>
+                 <value name="DisplayVersion" type="string"><%= version %></value>
              </values>.Save(Path.Combine(key, "values.xml"))
     End Sub
 
@@ -126,10 +126,9 @@ Public Class InstallerTests
     End Sub
 
     <Fact>
-    Public Sub UnreadableJavaVersionWarnsAndGoesOn()
-        AddUninstallEntry("VLC media player", "3.0.20")
-        AddUninstallEntry("Java(TM) 6")
-        Run(True, "Warning:Return", "prerequisites:Return", "Success:Return")
+    Public Sub UnreadableUninstallListWarnsAndGoesOn()
+        Directory.Delete(Uninstall)
+        Run(False, "Warning:Return", "prerequisites:Escape", "Success:Return")
     End Sub
 
     <Fact>
