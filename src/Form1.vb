@@ -170,8 +170,10 @@ Public Class Form1
             newKey.SetValue("", BeschreibungTyp)
             newKey.SetValue(Unterschlüsellesen1, Unterschlüsellesen2)
             newKey.SetValue(Unterschlüsellesen3, Unterschlüsellesen4)
+            newKey.Close()
             newKey2 = My.Computer.Registry.ClassesRoot.CreateSubKey(sOpen)
             newKey2.SetValue(Unterschlüsellesen5, "")
+            newKey2.Close()
 
             Dim Schlüssel1 As String = namedesdateityps
             Dim Schlüssel2 As String = namedesdateityps & "\" & "shell\open\command"
@@ -183,10 +185,13 @@ Public Class Form1
 
             Newkey3 = My.Computer.Registry.ClassesRoot.CreateSubKey(Schlüssel1)
             Newkey3.SetValue("", Wert1)
+            Newkey3.Close()
             Newkey4 = My.Computer.Registry.ClassesRoot.CreateSubKey(Schlüssel2)
             Newkey4.SetValue("", Wert2)
+            Newkey4.Close()
             Newkey5 = My.Computer.Registry.ClassesRoot.CreateSubKey(Schlüssel3)
             Newkey5.SetValue("", Wert3)
+            Newkey5.Close()
             Return True
         Catch e As Exception
             Return False
