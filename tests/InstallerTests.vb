@@ -89,9 +89,9 @@ Public Class InstallerTests
         Dim command = """" & Path.Combine(Bin, "easytranscript.exe") & """ ""%1"""
         For Each type In {".etp=easytranscript Transkript", ".etm=easytranscript Projekt"}
             Dim extension = type.Split("="c)(0), name = type.Split("="c)(1)
-            Assert.Equal(name, ClassesRootValue("" & extension))
-            Assert.Equal(command, ClassesRootValue("" & name & "/shell/open/command"))
-            Assert.Equal("""" & Path.Combine(Bin, "easytranscript.ico") & """", ClassesRootValue("" & name & "/DefaultIcon"))
+            Assert.Equal(name, ClassesRootValue(extension))
+            Assert.Equal(command, ClassesRootValue(name & "/shell/open/command"))
+            Assert.Equal("""" & Path.Combine(Bin, "easytranscript.ico") & """", ClassesRootValue(name & "/DefaultIcon"))
         Next
     End Sub
 
