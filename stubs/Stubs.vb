@@ -4,8 +4,8 @@
 ' and writes each request line to its output. As a proxy it also takes CONNECT and then speaks HTTPS itself,
 ' with a certificate for www.vendor.example that it makes at start and adds to this user's Mono trust store
 ' (under XDG_CONFIG_HOME), as a certificate authority would vouch for the vendor's. Started under the name
-' VLCInstaller.exe or JavaInstaller.exe,
-' it is that product's installer: it asks, and on Yes writes the product's Uninstall entry to the registry.
+' VLCInstaller.exe or JavaInstaller.exe, it is that product's installer: it asks, and on Yes writes the
+' product's Uninstall entry to the registry.
 Module Stubs
     Sub Main(args As String())
         If args.Length > 0 Then Serve(CInt(args(0))) Else Install(Path.GetFileName(Application.ExecutablePath))
@@ -49,7 +49,11 @@ Module Stubs
     End Sub
 
     Function TrustedCertificate(host As String) As X509Certificate2
-        Dim key As New Cryptography.RSACryptoServiceProvider(2048)
+        Dim key As Cryptography.RSACryptoServiceProvider, parameters As Cryptography.RSAParameters
+        Do ' Mono.Security writes a key part that starts with a zero byte in a form that Mono's TLS refuses
+            key = New Cryptography.RSACryptoServiceProvider(2048)
+            parameters = key.ExportParameters(True)
+        Loop While {parameters.D, parameters.DP, parameters.DQ, parameters.InverseQ}.Any(Function(part) part(0) = 0)
         Dim builder As New Mono.Security.X509.X509CertificateBuilder(3) With {
             .SubjectName = "CN=" & host, .IssuerName = "CN=" & host, .SubjectPublicKey = key, .SerialNumber = {1},
             .NotBefore = Now.AddDays(-1), .NotAfter = Now.AddDays(1), .Hash = "SHA256"}
