@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Net
 
 Public Class Form1
-    Dim WithEvents helper As New WebClient()
+    Dim WithEvents web As New WebClient()
     Dim WithEvents waiter As BackgroundWorker = New BackgroundWorker
     Dim p As Process
 
@@ -26,14 +26,14 @@ Public Class Form1
                 If Not IsInstalled("VLC") Then
                     ListBox1.Items.Add("VLC is required. Downloading...")
 
-                    helper.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/VLC" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "VLCInstaller.exe"))
+                    web.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/VLC" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "VLCInstaller.exe"))
                     workingstring = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "VLCInstaller.exe")
                     workingon = "VLC"
                 ElseIf Not IsInstalled("Java") Or javaneedsanupdate Then
                     javaneedsanupdate = False
                     ListBox1.Items.Add("Java is required. Downloading...")
 
-                    helper.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
+                    web.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
                     workingstring = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe")
                     workingon = "Java"
                 Else
@@ -55,12 +55,12 @@ Public Class Form1
         End Try
     End Sub
 
-    Private Sub web_DownloadProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs) Handles helper.DownloadProgressChanged
+    Private Sub web_DownloadProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs) Handles web.DownloadProgressChanged
         ProgressBar1.Value = e.ProgressPercentage
         Label1.Text = e.ProgressPercentage & " %"
     End Sub
 
-    Private Sub web_DownloadFileCompleted(ByVal sender As Object, ByVal e As ComponentModel.AsyncCompletedEventArgs) Handles helper.DownloadFileCompleted
+    Private Sub web_DownloadFileCompleted(ByVal sender As Object, ByVal e As ComponentModel.AsyncCompletedEventArgs) Handles web.DownloadFileCompleted
         Try
             If e.Error IsNot Nothing Then Throw e.Error
             ProgressBar1.Style = ProgressBarStyle.Marquee
@@ -128,7 +128,7 @@ Public Class Form1
 
                 workingstring = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe")
                 workingon = "Java"
-                helper.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
+                web.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
                 Return
             End If
 
