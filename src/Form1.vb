@@ -20,8 +20,7 @@ Public Class Form1
             Registerfile(".etp", "easytranscript Transkript", IO.Path.Combine(Application.StartupPath, "easytranscript.exe"), IO.Path.Combine(Application.StartupPath, "easytranscript.ico"))
             Registerfile(".etm", "easytranscript Projekt", IO.Path.Combine(Application.StartupPath, "easytranscript.exe"), IO.Path.Combine(Application.StartupPath, "easytranscript.ico"))
 
-            Dim answer3 As Integer = MessageBox.Show("Do you want to continue with the installation of the required software?", "prerequisites", MessageBoxButtons.YesNo)
-            If answer3 = MsgBoxResult.Yes Then
+            If MessageBox.Show("Do you want to continue with the installation of the required software?", "prerequisites", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 'download
                 If Not IsInstalled("VLC") Then
                     ListBox1.Items.Add("VLC is required. Downloading...")
