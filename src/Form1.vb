@@ -4,9 +4,9 @@ Imports System.Net
 Public Class Form1
     Dim WithEvents web As New WebClient()
     Dim WithEvents waiter As BackgroundWorker = New BackgroundWorker
-    Dim p As Process
+    Dim installer As Process
 
-    Dim workingstring As String = String.Empty
+    Dim installerpath As String = String.Empty
     Dim workingon As String = String.Empty
 
     Dim javaneedsanupdate As Boolean
@@ -26,14 +26,14 @@ Public Class Form1
                     ListBox1.Items.Add("VLC is required. Downloading...")
 
                     web.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/VLC" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "VLCInstaller.exe"))
-                    workingstring = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "VLCInstaller.exe")
+                    installerpath = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "VLCInstaller.exe")
                     workingon = "VLC"
                 ElseIf Not IsInstalled("Java") Or javaneedsanupdate Then
                     javaneedsanupdate = False
                     ListBox1.Items.Add("Java is required. Downloading...")
 
                     web.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
-                    workingstring = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe")
+                    installerpath = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe")
                     workingon = "Java"
                 Else
                     ProgressBar1.Hide()
@@ -65,8 +65,8 @@ Public Class Form1
             ProgressBar1.Style = ProgressBarStyle.Marquee
             Label1.Hide()
             ListBox1.Items.Add("Download successful. Please follow the steps described in the installer...")
-            Dim startInfo = New ProcessStartInfo(workingstring)
-            p = Process.Start(startInfo)
+            Dim startInfo = New ProcessStartInfo(installerpath)
+            installer = Process.Start(startInfo)
             waiter.RunWorkerAsync()
         Catch ex As Exception
             ProgressBar1.Hide()
@@ -107,7 +107,7 @@ Public Class Form1
     '#################### END SETUP ROUTINE
 
     Private Sub waiter_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles waiter.DoWork
-        p.WaitForExit()
+        installer.WaitForExit()
     End Sub
 
     '############## FINAL JAVA ROUTINE
@@ -125,7 +125,7 @@ Public Class Form1
                 Label1.Show()
                 ListBox1.Items.Add("Java is required. Downloading...")
 
-                workingstring = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe")
+                installerpath = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe")
                 workingon = "Java"
                 web.DownloadFileAsync(New Uri("https://www.vendor.example/easydownloads/installer/Java" & IIf(IntPtr.Size = 8, "64", "32") & ".exe"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), "JavaInstaller.exe"))
                 Return
