@@ -65,8 +65,7 @@ Public Class Form1
             ProgressBar1.Style = ProgressBarStyle.Marquee
             Label1.Hide()
             ListBox1.Items.Add("Download successful. Please follow the steps described in the installer...")
-            Dim startInfo = New ProcessStartInfo(installerpath)
-            installer = Process.Start(startInfo)
+            installer = Process.Start(installerpath)
             waiter.RunWorkerAsync()
         Catch ex As Exception
             ProgressBar1.Hide()
