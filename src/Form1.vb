@@ -155,8 +155,6 @@ Public Class Form1
             Dim Newkey3 As Microsoft.Win32.RegistryKey
             Dim Newkey4 As Microsoft.Win32.RegistryKey
             Dim Newkey5 As Microsoft.Win32.RegistryKey
-            Dim BeschreibungTyp As String = namedesdateityps 'Dateityptext in der Registry
-            Dim Erweiterung As String = endung 'Dateinamenerweiterung
             Dim sOpen As String = endung & "\" & "ShellNew"
 
             Dim Unterschlüsellesen1 As String = "Content Type"
@@ -164,8 +162,8 @@ Public Class Form1
             Dim Unterschlüsellesen3 As String = "PerceivedType"
             Dim Unterschlüsellesen4 As String = "text"
             Dim Unterschlüsellesen5 As String = "Nullfile"
-            newKey = My.Computer.Registry.ClassesRoot.CreateSubKey(Erweiterung)
-            newKey.SetValue("", BeschreibungTyp)
+            newKey = My.Computer.Registry.ClassesRoot.CreateSubKey(endung)
+            newKey.SetValue("", namedesdateityps)
             newKey.SetValue(Unterschlüsellesen1, Unterschlüsellesen2)
             newKey.SetValue(Unterschlüsellesen3, Unterschlüsellesen4)
             newKey.Close()
