@@ -157,18 +157,13 @@ Public Class Form1
             Dim Newkey5 As Microsoft.Win32.RegistryKey
             Dim sOpen As String = endung & "\" & "ShellNew"
 
-            Dim Unterschlüsellesen1 As String = "Content Type"
-            Dim Unterschlüsellesen2 As String = "text/plain"
-            Dim Unterschlüsellesen3 As String = "PerceivedType"
-            Dim Unterschlüsellesen4 As String = "text"
-            Dim Unterschlüsellesen5 As String = "Nullfile"
             newKey = My.Computer.Registry.ClassesRoot.CreateSubKey(endung)
             newKey.SetValue("", namedesdateityps)
-            newKey.SetValue(Unterschlüsellesen1, Unterschlüsellesen2)
-            newKey.SetValue(Unterschlüsellesen3, Unterschlüsellesen4)
+            newKey.SetValue("Content Type", "text/plain")
+            newKey.SetValue("PerceivedType", "text")
             newKey.Close()
             newKey2 = My.Computer.Registry.ClassesRoot.CreateSubKey(sOpen)
-            newKey2.SetValue(Unterschlüsellesen5, "")
+            newKey2.SetValue("Nullfile", "")
             newKey2.Close()
 
             Dim Schlüssel1 As String = namedesdateityps
