@@ -155,14 +155,14 @@ Public Class Form1
             Dim Newkey3 As Microsoft.Win32.RegistryKey
             Dim Newkey4 As Microsoft.Win32.RegistryKey
             Dim Newkey5 As Microsoft.Win32.RegistryKey
-            Dim sOpen As String = endung & "\" & "ShellNew"
+            Dim sShellNew As String = endung & "\" & "ShellNew"
 
             newKey = My.Computer.Registry.ClassesRoot.CreateSubKey(endung)
             newKey.SetValue("", namedesdateityps)
             newKey.SetValue("Content Type", "text/plain")
             newKey.SetValue("PerceivedType", "text")
             newKey.Close()
-            newKey2 = My.Computer.Registry.ClassesRoot.CreateSubKey(sOpen)
+            newKey2 = My.Computer.Registry.ClassesRoot.CreateSubKey(sShellNew)
             newKey2.SetValue("Nullfile", "")
             newKey2.Close()
 
