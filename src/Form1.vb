@@ -171,8 +171,8 @@ Public Class Form1
             Dim Schlüssel3 As String = namedesdateityps & "\" & "DefaultIcon"
 
             Dim Wert1 As String = namedesdateityps
-            Dim Wert2 As String = Chr(34) & pfadzuprogramm & Chr(34) & " " & Chr(34) & "%1" & Chr(34)
-            Dim Wert3 As String = Chr(34) & pfadzuicon & Chr(34)
+            Dim Wert2 As String = ControlChars.Quote & pfadzuprogramm & ControlChars.Quote & " " & ControlChars.Quote & "%1" & ControlChars.Quote
+            Dim Wert3 As String = ControlChars.Quote & pfadzuicon & ControlChars.Quote
 
             Newkey3 = My.Computer.Registry.ClassesRoot.CreateSubKey(Schlüssel1)
             Newkey3.SetValue("", Wert1)
